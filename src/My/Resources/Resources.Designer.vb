@@ -98,9 +98,9 @@ Namespace My.Resources
         '''<summary>
         '''  Recherche une ressource localisée de type System.Drawing.Icon similaire à (Icône).
         '''</summary>
-        Friend ReadOnly Property icone_hfsbox_64() As System.Drawing.Icon
+        Friend ReadOnly Property icone_norvonix_64() As System.Drawing.Icon
             Get
-                Dim obj As Object = ResourceManager.GetObject("icone_hfsbox_64", resourceCulture)
+                Dim obj As Object = ResourceManager.GetObject("icone_norvonix_64", resourceCulture)
                 Return CType(obj,System.Drawing.Icon)
             End Get
         End Property
