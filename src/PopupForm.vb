@@ -307,7 +307,7 @@ Public Class PopupForm
             start_info.WorkingDirectory = My.Computer.FileSystem.SpecialDirectories.ProgramFiles & "\Syncthing"
             ' /C makes cmd exit once syncthing.exe returns. -home points at the same folder that
             ' config.xml was read from.
-            start_info.Arguments = "/C syncthing.exe -gui-apikey=""YOUR_API_KEY"" -no-browser -home=""" + SyncThingConfigFolder + """ """
+            start_info.Arguments = "/C syncthing.exe -gui-apikey=""" + ModSyncThing.APIKEY + """ -no-browser -home=""" + SyncThingConfigFolder + """"
             System.Console.WriteLine("Starting SyncThing : " + SyncThingConfigFolder)
             ' CreateNoWindow only takes effect when UseShellExecute is False.
             start_info.UseShellExecute = False
