@@ -24,4 +24,18 @@ Public Class ConfigTests
                      File.ReadAllLines(Form.ConfigFile))
     End Sub
 
+    <Fact>
+    Public Sub StartWithWindowsWritesThenDeletesTheRunEntry()
+        Prepare("[MAIN]" & vbLf & "Minimize=False" & vbLf & "StartSync=False" & vbLf & "StartWindows=False")
+        Dim Form As New PopupForm
+        Form.IsLoading = False
+        Dim Run As Func(Of Object) = Function() My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").GetValue("BrasaNex")
+
+        Form.CheckBox1.Checked = True
+        Assert.Equal(Form.BrasaNexEXE, Run())
+
+        Form.CheckBox1.Checked = False
+        Assert.Null(Run())
+    End Sub
+
 End Class
