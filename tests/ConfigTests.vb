@@ -2,25 +2,25 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub StartReadsTheServiceAddressTheFolderAndTheCheckboxes()
-        Dim Home As String = Prepare("[MAIN]" & vbLf & "Minimize=False" & vbLf & "StartSync=False" & vbLf & "StartWindows=True", "127.0.0.1:9999")
+        Dim Home As String = Prepare("[MAIN]" & vbLf & "Minimize=False" & vbLf & "StartSync=False" & vbLf & "StartWindows=False", "127.0.0.1:9999")
         Dim Form As New PopupForm
 
         Assert.Equal("http://127.0.0.1:9999", Form.STWeb)
         Assert.Equal(Home & "/NorvoNix\HyperSpin.exe", Form.GetHFSBOXPATH(Form.SyncThingXML))
         Assert.False(Form.CheckBox3.Checked)
         Assert.False(Form.CheckBox2.Checked)
-        Assert.True(Form.CheckBox1.Checked)
+        Assert.False(Form.CheckBox1.Checked)
     End Sub
 
     <Fact>
     Public Sub ChangingACheckboxRewritesTheFileAndAMissingKeyIsTakenAsTrue()
-        Dim Home As String = Prepare("[MAIN]" & vbLf & "Minimize=False" & vbLf & "StartSync=False")
+        Dim Home As String = Prepare("[MAIN]" & vbLf & "StartSync=False" & vbLf & "StartWindows=False")
         Dim Form As New PopupForm
         Form.IsLoading = False
 
-        Form.CheckBox3.Checked = True
+        Form.CheckBox2.Checked = True
 
-        Assert.Equal({"[MAIN]", "Minimize=True", "StartSync=False", "StartWindows=True", "Forums=http://forums.example"},
+        Assert.Equal({"[MAIN]", "StartSync=True", "StartWindows=False", "Minimize=True", "Forums=http://forums.example"},
                      File.ReadAllLines(Form.ConfigFile))
     End Sub
 
