@@ -14,7 +14,7 @@ Public Class ConfigTests
 
     <Fact>
     Public Sub ChangingACheckboxRewritesTheFileAndAMissingKeyIsTakenAsTrue()
-        Dim Home As String = Prepare("[MAIN]" & vbLf & "StartSync=False" & vbLf & "StartWindows=False")
+        Prepare("[MAIN]" & vbLf & "StartSync=False" & vbLf & "StartWindows=False")
         Dim Form As New PopupForm
         Form.IsLoading = False
 

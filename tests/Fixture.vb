@@ -13,7 +13,7 @@ Module Fixture
             "<configuration><folder id=""Other"" path=""" & Home & "/Other""/>" &
             "<folder id=""NorvoNix"" path=""" & Home & "/NorvoNix""/>" &
             "<gui><address>" & Address & "</address><apikey>k</apikey></gui></configuration>")
-        If Cfg IsNot Nothing Then File.WriteAllText(Path.Combine(Home, "Syncthing", "BrasaNex.cfg"), Cfg)
+        File.WriteAllText(Path.Combine(Home, "Syncthing", "BrasaNex.cfg"), Cfg)
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", Home)
         Return Home
     End Function
