@@ -86,10 +86,14 @@ Module Syncthing
     ''' which is not the last key.
     ''' </summary>
     Function Model(ByVal IndexFile As String, ByVal Folder As String) As String
-        Dim Indexed() As String = If(File.Exists(IndexFile), File.ReadAllLines(IndexFile), New String() {})
+        Dim Indexed() As String = New String() {}
+        Dim Version As Long = 0
+        If File.Exists(IndexFile) Then
+            Indexed = File.ReadAllLines(IndexFile)
+            Version = File.GetLastWriteTimeUtc(IndexFile).Ticks \ TimeSpan.TicksPerSecond
+        End If
         Dim Local() As String = FilesIn(Folder)
         Dim Need As Integer = Indexed.Except(Local).Count()
-        Dim Version As Long = If(File.Exists(IndexFile), File.GetLastWriteTimeUtc(IndexFile).Ticks \ TimeSpan.TicksPerSecond, 0)
         Return "{""globalFiles"":" & Indexed.Length & ",""localFiles"":" & Local.Length & ",""needFiles"":" & Need &
                ",""state"":""" & If(Need > 0, "syncing", "idle") & """,""version"":" & Version & "}"
     End Function
