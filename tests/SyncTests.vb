@@ -48,6 +48,8 @@ Public Class SyncTests
         WaitForService()
 
         MenuItem(Form, "&Quitter").PerformClick()
+        ' Application.Exit leaves a quit message that would end the next test's message box.
+        Application.DoEvents()
 
         Assert.True(Form.IsDisposed)
         WaitFor(Function() Running() = 0)

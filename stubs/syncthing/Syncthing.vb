@@ -23,8 +23,14 @@ Module Syncthing
             If Arg.StartsWith("-home=") Then Home = Arg.Substring("-home=".Length)
         Next
         If Environment.GetEnvironmentVariable(ServingCopy) Is Nothing Then Return Monitor(Args)
-        Return Serve(ApiKey, Home)
+        ' Mono at times hangs on its way out after the listener has served, so the serving copy
+        ' ends at once with its code.
+        Dim Code As Integer = Serve(ApiKey, Home)
+        _exit(Code)
+        Return Code
     End Function
+
+    Declare Sub _exit Lib "libc" (ByVal Code As Integer)
 
     Function Monitor(ByVal Args() As String) As Integer
         Dim Info As New ProcessStartInfo(Process.GetCurrentProcess().MainModule.FileName, String.Join(" ", Args.Select(Function(Arg) """" & Arg & """")))
