@@ -46,7 +46,9 @@ Module ModSyncThing
                 reqst.Close()
             End If
         End Try
-
+        ' Until its response is closed, the request holds one of the few connections to the service.
+        wresp = CType(wreq.GetResponse(), HttpWebResponse)
+        wresp.Close()
 
     End Sub
 

@@ -749,6 +749,9 @@ Public Class PopupForm
                 Console.WriteLine(ex.Message.ToString)
             End Try
             ' Clean up 
+            If Not webResp Is Nothing Then
+                webResp.Close()
+            End If
             webReq = Nothing
             webResp = Nothing
             sr = Nothing

@@ -11,11 +11,13 @@ Public Class SyncTests
 
         First.Button1.PerformClick()
         WaitForService()
-        Dim Serving As Integer = Process.GetProcessesByName("syncthing").Max(Function(P) P.Id)
 
-        MenuItem(New PopupForm, "&Démarrer la synchro").PerformClick()
-        WaitFor(Function() Process.GetProcessesByName("syncthing").Max(Function(P) P.Id) <> Serving)
-        WaitForService()
+        For Each Time As Integer In {1, 2, 3}
+            Dim Serving As Integer = Process.GetProcessesByName("syncthing").Max(Function(P) P.Id)
+            MenuItem(New PopupForm, "&Démarrer la synchro").PerformClick()
+            WaitFor(Function() Process.GetProcessesByName("syncthing").Max(Function(P) P.Id) <> Serving)
+            WaitForService()
+        Next
     End Sub
 
     <Fact>
