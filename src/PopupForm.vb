@@ -138,10 +138,12 @@ Public Class PopupForm
                 ' Start with Windows
                 Try
                     CheckBox1.Checked = CBool(INICFG.GetSection("MAIN").GetKey("StartWindows").GetValue())
-                    Try
-                        My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True).SetValue(Application.ProductName, BrasaNexEXE)
-                    Catch ex As Exception
-                    End Try
+                    If CheckBox1.Checked = True Then
+                        Try
+                            My.Computer.Registry.CurrentUser.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True).SetValue(Application.ProductName, BrasaNexEXE)
+                        Catch ex As Exception
+                        End Try
+                    End If
 
                 Catch ex As Exception
                     INICFG.GetSection("MAIN").AddKey("StartWindows").SetValue(True)

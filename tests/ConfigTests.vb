@@ -36,6 +36,10 @@ Public Class ConfigTests
 
         Form.CheckBox1.Checked = False
         Assert.Null(Run())
+
+        ' A start with StartWindows=False saved leaves the entry away.
+        Dim Again As New PopupForm
+        Assert.Null(Run())
     End Sub
 
 End Class
