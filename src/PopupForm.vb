@@ -266,7 +266,7 @@ Public Class PopupForm
             IsLoading = False
         End If
         SetIcons()
-        If CheckBox3.Checked = True Then
+        If CheckBox3.Checked = True And Me.Visible = False Then
             balloonPop(3000, "BrasaNex placé ici !", "Info")
         End If
     End Sub
