@@ -301,7 +301,11 @@ Public Class PopupForm
             If System.Environment.GetEnvironmentVariable("STGUIASSETS") Is Nothing = True Then
                 System.Console.WriteLine("Setting ENV STGUIASSETS to gui")
                 Environment.SetEnvironmentVariable("STGUIASSETS", "gui", EnvironmentVariableTarget.User)
-                Environment.SetEnvironmentVariable("STGUIASSETS", "gui", EnvironmentVariableTarget.Machine)
+                ' Only an administrator may write the machine-scope value.
+                Try
+                    Environment.SetEnvironmentVariable("STGUIASSETS", "gui", EnvironmentVariableTarget.Machine)
+                Catch ex As Exception
+                End Try
                 Environment.SetEnvironmentVariable("STGUIASSETS", "gui", EnvironmentVariableTarget.Process)
 
             End If
