@@ -245,7 +245,7 @@ Public Class PopupForm
     End Sub
 
 
-    Private Sub CancelButton_Click(ByVal sender As System.Object, _
+    Private Sub CancelFormButton_Click(ByVal sender As System.Object, _
         ByVal e As System.EventArgs) Handles CancelFormButton.Click
         Me.Visible = False
         Tray.Visible = True
@@ -271,7 +271,7 @@ Public Class PopupForm
         End If
     End Sub
 
-    Private Sub Form1_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub PopupForm_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If Me.WindowState = FormWindowState.Minimized Then
             Me.Visible = False
             Tray.Visible = True
@@ -559,9 +559,9 @@ Public Class PopupForm
 
 
     ''' <summary>
-    ''' This handles MouseClick, so clicking the address opens the forum through the Help menu item.
+    ''' Clicking the address opens the forum through the Help menu item.
     ''' </summary>
-    Private Sub RichTextBox1_TextChanged(sender As Object, e As EventArgs) Handles RichTextBox1.MouseClick
+    Private Sub RichTextBox1_MouseClick(sender As Object, e As EventArgs) Handles RichTextBox1.MouseClick
         mnuHelp.PerformClick()
     End Sub
 
@@ -791,7 +791,7 @@ Public Class PopupForm
         End If
     End Sub
 
-    Private Sub CalculatorAboutForm_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+    Private Sub PopupForm_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
         ' Each correct key in order advances index through 0 to 8. Any wrong key resets it to 0.
         ' After the full sequence, index stays at 9, so each further press of the last key plays
         ' the sound again.
