@@ -160,7 +160,7 @@ Public Class PopupForm
                 End Try
 
             Catch ex As Exception
-                MsgBox("Erreur pendant la lecture du fichier config : " & ex.Message.ToString)
+                MsgBox("Erreur pendant la lecture du fichier config : " & ex.Message)
             End Try
         Else
             ' When there is no file, one is written from the current checkbox states, which the
@@ -179,7 +179,7 @@ Public Class PopupForm
         End If
 
         Try
-            Console.WriteLine("Launching GetSTURL function with param : " + (SyncThingXML.ToString))
+            Console.WriteLine("Launching GetSTURL function with param : " + SyncThingXML)
             STWeb = GetSTURL(SyncThingXML)
 
         Catch ex As Exception
@@ -240,7 +240,7 @@ Public Class PopupForm
 
 
         Catch ex As Exception
-            MsgBox("Erreur pendant la sauvegarde du fichier config (il faut exécuter en ADMIN): " & ex.Message.ToString)
+            MsgBox("Erreur pendant la sauvegarde du fichier config (il faut exécuter en ADMIN): " & ex.Message)
         End Try
     End Sub
 
@@ -664,7 +664,7 @@ Public Class PopupForm
                 Next
             Next
         Catch ex As Exception
-            Console.WriteLine("Error in GetSTURL func : " & ex.Message.ToString)
+            Console.WriteLine("Error in GetSTURL func : " & ex.Message)
         End Try
         ' Label3 shows ModSyncThing.APIKEY. The apikey element in the file is only logged.
         If ModSyncThing.APIKEY = "" Then
@@ -752,7 +752,7 @@ Public Class PopupForm
             Catch ex As System.Exception
                 ' A failed request leaves TSState as it was, and the tick still refreshes the
                 ' icons.
-                Console.WriteLine(ex.Message.ToString)
+                Console.WriteLine(ex.Message)
             End Try
             ' Clean up 
             If Not webResp Is Nothing Then
